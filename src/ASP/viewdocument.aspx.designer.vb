@@ -7,6 +7,7 @@ Imports System.Web.UI.HtmlControls
 Namespace ASP
 Public Class passwords_documents_viewdocument_aspx
     Inherits Global.passwords_documents_viewdocument
+    Implements System.Web.SessionState.IRequiresSessionState
 
     Private Shared __initialized As Boolean
 
