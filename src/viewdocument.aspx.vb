@@ -38,7 +38,7 @@ Public Class passwords_documents_viewdocument
 
         If _DataTable.Rows.Count = 0 Then
             ' User does not have access to this particular document, so redirect to the record not found page
-            System.Web.HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & MethodBase.GetCurrentMethod().Name.ToString()
+            System.Web.HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & MethodBase.GetCurrentMethod().Name
             ' Passing False keeps the thread running, so the method goes on to Dispose rather than
             ' aborting.
             Response.Redirect("/error/recordnotfound.aspx", False)
@@ -103,7 +103,7 @@ Public Class passwords_documents_viewdocument
 
         If _DataTable.Rows.Count = 0 Then
             ' User does not have access to this particular document, so redirect to the record not found page
-            System.Web.HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & MethodBase.GetCurrentMethod().Name.ToString()
+            System.Web.HttpContext.Current.Session("FunctionCall") = "Page = " & Page.Request.Url.AbsolutePath & ", Method = " & MethodBase.GetCurrentMethod().Name
             Response.Redirect("/error/recordnotfound.aspx", False)
         Else
 
