@@ -30,7 +30,7 @@ Public Class passwords_documents_viewdocument
     ''' password ID.
     ''' </summary>
     Sub ViewPasswordListDocument()
-        Dim _DataTable As New DataTable
+        Dim _DataTable As DataTable
 
         Dim _DocumentID As String = CType(Session("DocumentID"), String)
 
@@ -95,7 +95,7 @@ Public Class passwords_documents_viewdocument
     ''' Same flow for a password record; the audit entry carries PasswordID.
     ''' </summary>
     Sub ViewPasswordDocument()
-        Dim _DataTable As New DataTable
+        Dim _DataTable As DataTable
 
         Dim _DocumentID As String = CType(Session("DocumentID"), String)
 
